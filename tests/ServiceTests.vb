@@ -65,6 +65,8 @@ Public Class ServiceTests
         Run($"MONO_EVENTLOG_TYPE=local:{Dir}/eventlog mono-service -l:{Dir}/DirMon.lock -d:{Dir} {Root}/src/bin/Debug/net48/Dirmon.exe")
         Dim Written As String() = Entries(Dir & "/eventlog/Application", 2)
         Run($"kill $(cat {Dir}/DirMon.lock)")
+        WaitFor(Function() Not File.Exists(Dir & "/DirMon.lock"))
+        Directory.Delete(Dir, True)
 
         Assert.StartsWith("Error: Start Service Error, Exception=System.IO.FileNotFoundException", Written(1))
     End Sub
