@@ -75,7 +75,7 @@ Public Class StartSvc
 
             ' Start the actual service. http://stackoverflow.com/questions/13198998/start-process-under-a-different-user
             ' In C++, we could use CreateProcessAsUser
-            Shell("C:\Program Files\SelvaTec\DirMon\DirMon.exe", AppWinStyle.MinimizedNoFocus)
+            Shell("""C:\Program Files\SelvaTec\DirMon\DirMon.exe""", AppWinStyle.MinimizedNoFocus)
 
             WriteEventLog("StartedDirMon Service", Diagnostics.EventLogEntryType.Information)
             [Shared].EventLog.Dispose()
@@ -83,6 +83,9 @@ Public Class StartSvc
 
         Catch ex As Exception
             WriteEventLog("Start Service Error, Exception=" & ex.ToString(), Diagnostics.EventLogEntryType.Error)
+            [Shared].EventLog.Dispose()
+            [Shared].EventLog = Nothing
+            Throw
         End Try
     End Sub
 
@@ -106,6 +109,8 @@ Public Class StartSvc
 
         Catch ex As Exception
             WriteEventLog("Stop Service Error, Exception=" & ex.ToString(), Diagnostics.EventLogEntryType.Error)
+            [Shared].EventLog.Dispose()
+            [Shared].EventLog = Nothing
         End Try
     End Sub
 

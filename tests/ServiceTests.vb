@@ -47,6 +47,8 @@ Public Class ServiceTests
     Public Sub StartsAndStopsDirMon()
         Dim Log As String = Path.Combine(Root, "run/eventlog")
         If Directory.Exists(Log) Then Directory.Delete(Log, True)
+        ' A program at the path's first word, C:\Program, must not run in DirMon.exe's place.
+        Run("mkdir -p run/C: && ln -sf $PWD/stubs/DirMon.exe run/C:/Program && ln -sf $PWD/stubs/DirMon.exe 'run/C:\Program'")
 
         Assert.Equal(0, Run("./start.sh"))
         Assert.Equal({"Information: Starting DirMon Service", "Information: StartedDirMon Service"}, Entries(Log & "/Application", 2))
@@ -55,6 +57,7 @@ Public Class ServiceTests
         Assert.Equal(0, Run("kill $(cat run/DirMon.lock)"))
         Assert.Equal({"Information: Stopping DirMon Service", "Information: Stopped DirMon Service"}, Entries(Log & "/Application", 4).Skip(2))
         Assert.True(WaitFor(Function() Run("pgrep -x DirMon.exe") = 1))
+        Run("rm run/C:/Program 'run/C:\Program'")
     End Sub
 
     <Fact>
