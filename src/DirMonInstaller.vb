@@ -51,12 +51,12 @@ Imports System.Configuration.Install
         Me.ServiceProcessInstaller = New System.ServiceProcess.ServiceProcessInstaller
         Me.ServiceInstaller = New System.ServiceProcess.ServiceInstaller
         '
-        'serviceProcessInstaller1
+        'ServiceProcessInstaller
         '
         Me.ServiceProcessInstaller.Password = Nothing
         Me.ServiceProcessInstaller.Username = Nothing
         '
-        'ProjectInstaller
+        'DirMonInstaller
         '
         Me.Installers.AddRange(New System.Configuration.Install.Installer() {Me.ServiceProcessInstaller, Me.ServiceInstaller})
 
